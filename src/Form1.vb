@@ -290,6 +290,7 @@ Public Class Form1
         time_passed = 0
         Label4.Text = ""
         Scrnshot_Timer.Enabled = CheckBox1.Checked
+        My.Settings.use_scr = CheckBox1.Checked
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
@@ -332,7 +333,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub NotifyIcon1_MouseDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles NotifyIcon1.Click
+    Private Sub NotifyIcon1_MouseDoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NotifyIcon1.Click
         NotifyIcon1.Visible = False
         Me.Show()
         Me.Activate()
