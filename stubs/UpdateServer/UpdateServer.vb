@@ -1,7 +1,7 @@
 ' Stand-in for the two update servers that chkup.checkforupdates asks
 ' (updates-one.example and updates-two.example), which can't be had here.
 ' Usage: mono UpdateServer.exe PORT FOLDER
-' Listens on 127.0.0.1:PORT as an HTTP proxy would, so the program reaches it through
+' Listens on 127.0.0.1:PORT as an HTTP proxy, so the program reaches it through
 ' http_proxy=http://127.0.0.1:PORT, and answers each GET with the file FOLDER/<host>/<path>,
 ' or 404 when there is none.
 Imports System.IO
@@ -26,22 +26,15 @@ Public Module UpdateServer
     Private Sub Answer(stream As NetworkStream, folder As String)
         Dim reader As New StreamReader(stream, Encoding.ASCII)
         Dim requestLine As String = reader.ReadLine()
-        Dim host As String = ""
-        Dim line As String = reader.ReadLine()
-        While Not String.IsNullOrEmpty(line)
-            If line.StartsWith("Host:", StringComparison.OrdinalIgnoreCase) Then host = line.Substring(5).Trim()
-            line = reader.ReadLine()
-        End While
         If requestLine Is Nothing Then Return
+        While Not String.IsNullOrEmpty(reader.ReadLine())
+        End While
 
-        ' A proxy request names the whole URL; a direct one names the path and sends Host.
+        ' Through a proxy the request line names the whole URL: GET http://host/path HTTP/1.1
         Dim parts() As String = requestLine.Split(" "c)
         Dim target As Uri = Nothing
-        If parts.Length < 2 OrElse Not Uri.TryCreate(parts(1), UriKind.Absolute, target) Then
-            Uri.TryCreate("http://" & host & If(parts.Length > 1, parts(1), "/"), UriKind.Absolute, target)
-        End If
         Dim file As String = Nothing
-        If parts(0) = "GET" AndAlso target IsNot Nothing Then
+        If parts(0) = "GET" AndAlso parts.Length > 1 AndAlso Uri.TryCreate(parts(1), UriKind.Absolute, target) Then
             file = Path.Combine(folder, target.Host, Uri.UnescapeDataString(target.AbsolutePath).TrimStart("/"c))
         End If
 
