@@ -26,7 +26,7 @@ Public Class Form1
             Height = Bottom - Top
         End Function
         Public Function Width() As Integer
-            Width = Left - Right
+            Width = Right - Left
         End Function
 
         Public Shared Operator =(ByVal r1 As Rect, ByVal r2 As Rect) As Boolean
@@ -88,6 +88,8 @@ Public Class Form1
             Dim g As Graphics = Graphics.FromImage(transparent)
             g.FillRectangle(Brushes.Transparent, 0, 0, 60, 60)
             Dim transparentCurHandle As IntPtr = transparent.GetHicon()
+            g.Dispose()
+            transparent.Dispose()
             Dim transparentCur As New Cursor(transparentCurHandle)
             blackform.Cursor = transparentCur
 
@@ -112,6 +114,7 @@ Public Class Form1
                     ' clears the screen.
                     If blackform.DesktopBounds.Contains(MousePosition) And MousePosition <> old_mp1 Then
                         blackform.Hide()
+                        time_passed = 0
                         event_timer.Stop()
                     End If
                     If fg_onscreen() = True And fhwnd <> blackform.Handle And fg_changed() Then
@@ -217,7 +220,7 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_Closing(sender As Object, e As EventArgs) Handles Me.FormClosing
-        My.Settings.scr_int = Convert.ToInt32(TbInterval.Text)
+        My.Settings.scr_int = Val(TbInterval.Text)
         My.Settings.use_scr = CheckBox1.Checked
         My.Settings.reset_on_mouse = CheckBox2.Checked
         My.Settings.screen = Convert.ToInt32(ComboBox1.SelectedItem)

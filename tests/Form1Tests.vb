@@ -69,6 +69,13 @@ Public Class Form1Tests
         form.CheckBox1.Checked = True
         Pump(3000, Function() black.Visible)
         Assert.True(black.Visible)
+        ' Pointer movement restores the screen and, with Reset on Mouse Movement off, starts the
+        ' countdown again.
+        Cursor.Position = Screen.AllScreens(0).Bounds.Location + New Size(300 + Cursor.Position.X Mod 50, 300)
+        Pump(500, Function() Not black.Visible)
+        Assert.False(black.Visible)
+        Pump(3000, Function() black.Visible)
+        Assert.True(black.Visible)
         Raise(black, "OnKeyDown", New KeyEventArgs(Keys.A))
         form.Close()
     End Sub
@@ -245,7 +252,11 @@ Public Class Form1Tests
         Assert.Equal(Screen.AllScreens.Length.ToString(), again.ComboBox1.SelectedItem)
         Assert.Equal(0.25, ScreenSave.My.Settings.threshold, 3)
         again.CheckBox1.Checked = False
+        ' An emptied interval box still lets the window close and store the rest.
+        again.TbInterval.Text = ""
+        again.CheckBox2.Checked = False
         again.Close()
+        Assert.False(ScreenSave.My.Settings.reset_on_mouse)
     End Sub
 
 End Class
