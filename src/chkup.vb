@@ -14,8 +14,8 @@ Public Class chkup
         Dim line_split() As String = {}
         Dim line_split_old() As String = {}
         Dim servers() As String = New String(num_servers) {}
-        servers(0) = "http://updates-one.example/upd/crtsave.txt"
-        servers(1) = "http://updates-two.example/upd/crtsave.txt"
+        servers(0) = "https://updates-one.example/upd/crtsave.txt"
+        servers(1) = "https://updates-two.example/upd/crtsave.txt"
 
         'we need to handle progress now and then
         AddHandler web_client.DownloadProgressChanged, Sub() Application.DoEvents()
@@ -38,17 +38,20 @@ Public Class chkup
                     If line_split(0) = "!UPD" Then
                         up = True
                     Else
+                        line_split = line_split_old
                         Exit For
                     End If
-                    If Convert.ToDouble(line_split(1)) > currentversion Then
+                    If Convert.ToDouble(line_split(1), Globalization.CultureInfo.InvariantCulture) > currentversion Then
                         update_available = True
                     End If
                     If line_split_old.Length > 0 Then
-                        If line_split(1) > line_split_old(1) Then
+                        If line_split(1) < line_split_old(1) Then
                             line_split = line_split_old
                         Else
                             line_split_old = line_split
                         End If
+                    Else
+                        line_split_old = line_split
                     End If
                 Catch ex As WebException
                     WriteLine("Error 404")

@@ -1,11 +1,13 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Net
+Imports System.Reflection
 Imports System.Net.Sockets
 Imports System.Threading
 Imports ScreenSave
 
 ' Job 12: chkup.checkforupdates against the update-server stand-in on loopback, reached as the
-' program reaches it, through an HTTP proxy.
+' program reaches it, through an HTTP proxy and over TLS.
 Public Class UpdateCheckTests
 
     Private Shared ReadOnly folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
@@ -30,7 +32,11 @@ Public Class UpdateCheckTests
         Return free
     End Function
 
-    ' Serves these replies (host -> crtsave.txt), runs the check and returns what it printed.
+    ' The text of the Yes/No box that the last check showed, or Nothing.
+    Private Shared shown As String
+
+    ' Serves these replies (host -> crtsave.txt), runs the check, answers No to its box and returns
+    ' what it printed.
     Private Shared Function Check(ParamArray replies() As String) As String
         If Directory.Exists(folder) Then Directory.Delete(folder, True)
         For i As Integer = 0 To replies.Length - 1 Step 2
@@ -38,6 +44,18 @@ Public Class UpdateCheckTests
             File.WriteAllText(Path.Combine(folder, replies(i), "upd", "crtsave.txt"), replies(i + 1))
         Next
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & port)
+        ' Trusts the stand-in's own certificate, as a user does who adds it to the trusted ones.
+        ServicePointManager.ServerCertificateValidationCallback =
+            Function(sender, certificate, chain, errors) certificate.GetCertHashString() = UpdateServer.UpdateServer.Certificate.GetCertHashString()
+        shown = Nothing
+        Dim answer As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler answer.Tick, Sub()
+                                    Dim box As Form = Application.OpenForms.OfType(Of Form)().FirstOrDefault(Function(f) f.Modal)
+                                    If box Is Nothing Then Return
+                                    shown = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
+                                    box.DialogResult = DialogResult.No
+                                End Sub
+        answer.Start()
         chkup.up = False
         chkup.update_available = False
         Dim printed As New StringWriter()
@@ -46,17 +64,25 @@ Public Class UpdateCheckTests
         Try
             chkup.checkforupdates()
         Finally
+            answer.Dispose()
             System.Console.SetOut(console)
         End Try
         Return printed.ToString()
     End Function
 
     <Fact>
-    Sub OlderVersion_NoUpdateAndNoBox()
+    Sub OlderVersion_NoUpdateAndNoBox_AlsoWhereCommaIsTheDecimalSeparator()
         Dim reply As String = "!UPD" & vbLf & "0.4" & vbLf & "http://downloads.example/crtsaver.zip" & vbLf & "Old"
-        Check("updates-one.example", reply, "updates-two.example", reply)
+        Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Try
+            Check("updates-one.example", reply, "updates-two.example", reply)
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Assert.True(chkup.up)
         Assert.False(chkup.update_available)
+        Assert.Null(shown)
     End Sub
 
     <Fact>
@@ -65,6 +91,10 @@ Public Class UpdateCheckTests
                                       "updates-two.example", "!UPD" & vbLf & "0.4" & vbLf & "x" & vbLf & "Old")
         Assert.DoesNotContain("Checking update server 2", printed)
         Assert.False(chkup.up)
+        ' After a newer version from the first server, the box shows that server's message.
+        Check("updates-one.example", "!UPD" & vbLf & "0.6" & vbLf & "http://downloads.example/crtsaver-0.6.zip" & vbLf & "CRTSaver 0.6 is out.&nDownload it now?",
+              "updates-two.example", "<html>moved</html>")
+        Assert.Equal("CRTSaver 0.6 is out." & vbLf & "Download it now?", shown)
     End Sub
 
     <Fact>
