@@ -71,7 +71,7 @@ Public Class Form1Tests
         Assert.True(black.Visible)
         ' Pointer movement restores the screen and, with Reset on Mouse Movement off, starts the
         ' countdown again.
-        Cursor.Position = Screen.AllScreens(0).Bounds.Location + New Size(300 + Cursor.Position.X Mod 50, 300)
+        MovePointer()
         Pump(500, Function() Not black.Visible)
         Assert.False(black.Visible)
         Pump(3000, Function() black.Visible)
@@ -101,7 +101,7 @@ Public Class Form1Tests
         Dim black As Form = Field(form, "blackform")
         form.Button3.PerformClick()
         Pump(300)
-        Cursor.Position = Screen.AllScreens(0).Bounds.Location + New Size(100 + Cursor.Position.X Mod 50, 100)
+        MovePointer()
         Pump(500, Function() Not black.Visible)
         Assert.False(black.Visible)
 
@@ -198,7 +198,7 @@ Public Class Form1Tests
         form.CheckBox2.Checked = True
         Pump(1600)
         Assert.True(Field(form, "time_passed") >= 1000)
-        Cursor.Position = Screen.AllScreens(0).Bounds.Location + New Size(200 + Cursor.Position.X Mod 50, 200)
+        MovePointer()
         Pump(300)
         Assert.True(Field(form, "time_passed") <= 500, "countdown not reset")
         form.Close()

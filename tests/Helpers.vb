@@ -26,6 +26,11 @@ Module Helpers
         End While
     End Sub
 
+    ' Moves the pointer to another spot near the top-left of the first screen, never where it is.
+    Sub MovePointer()
+        Cursor.Position = Screen.AllScreens(0).Bounds.Location + New Size(100 + (Cursor.Position.X + 1) Mod 50, 100)
+    End Sub
+
     Function Field(form As Object, name As String) As Object
         Return form.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form)
     End Function

@@ -1,8 +1,8 @@
 Imports System.Globalization
 Imports System.IO
 Imports System.Net
-Imports System.Reflection
 Imports System.Net.Sockets
+Imports System.Reflection
 Imports System.Threading
 Imports ScreenSave
 
