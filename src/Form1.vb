@@ -336,13 +336,13 @@ Public Class Form1
 
     End Sub
 
-    Private Sub NotifyIcon1_MouseDoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NotifyIcon1.Click
+    Private Sub NotifyIcon1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NotifyIcon1.Click
         NotifyIcon1.Visible = False
         Me.Show()
         Me.Activate()
     End Sub
 
-    Private Sub Label5_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Label5.MouseDown
+    Private Sub Label5_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Label5.MouseDown
         If e.Button = MouseButtons.Left Then
             show_percent = Not show_percent
             Threshold_upd()
@@ -367,7 +367,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub TrackBar1_Scroll(sender As Object, e As EventArgs) Handles TrackBar1.ValueChanged
+    Private Sub TrackBar1_ValueChanged(sender As Object, e As EventArgs) Handles TrackBar1.ValueChanged
         My.Settings.threshold = TrackBar1.Value / TrackBar1.Maximum
         Threshold_upd()
 
