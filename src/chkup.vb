@@ -1,10 +1,9 @@
 Imports System
 Imports System.Console
 Imports System.Net
-Imports System.Net.Mail
 Imports System.Windows.Forms
 Public Class chkup
-    Public Shared num_servers As Integer = 1
+    Public Shared last_server_index As Integer = 1
     Public Shared up As Boolean = False
     Public Shared update_available As Boolean = False
     Public Shared currentversion As Double = 0.5
@@ -13,7 +12,7 @@ Public Class chkup
         Dim line As String = ""
         Dim line_split() As String = {}
         Dim line_split_old() As String = {}
-        Dim servers() As String = New String(num_servers) {}
+        Dim servers() As String = New String(last_server_index) {}
         servers(0) = "https://updates-one.example/upd/crtsave.txt"
         servers(1) = "https://updates-two.example/upd/crtsave.txt"
 
