@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Reflection
 Imports ScreenSave
 
-' One test a job of shared/JOBS.md (1 to 11), through Form1 as the program opens it.
+' Tests of Form1, opened as the program opens it.
 Public Class Form1Tests
     Implements IDisposable
 

@@ -6,7 +6,7 @@ Imports System.Reflection
 Imports System.Threading
 Imports ScreenSave
 
-' Job 12: chkup.checkforupdates against the update-server stand-in on loopback, reached as the
+' chkup.checkforupdates against the update-server stand-in on loopback, reached as the
 ' program reaches it, through an HTTP proxy and over TLS.
 Public Class UpdateCheckTests
 
