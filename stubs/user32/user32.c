@@ -51,8 +51,9 @@ int SetForegroundWindow(int32_t hwnd) {
     xcb_configure_window(conn, top, XCB_CONFIG_WINDOW_STACK_MODE, &above);
     xcb_generic_error_t *err = xcb_request_check(conn,
         xcb_set_input_focus_checked(conn, XCB_INPUT_FOCUS_PARENT, (uint32_t)hwnd, XCB_CURRENT_TIME));
+    int focused = err == NULL;
     free(err);
-    return err == NULL;
+    return focused;
 }
 
 int ClientToScreen(intptr_t hwnd, POINT *point) {
